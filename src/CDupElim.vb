@@ -26,6 +26,10 @@ Imports ElnetoShared.CYSUtil
 
     End Sub
 
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
     Private ReadOnly Property Key() As String Implements IModuleAPI.Key
         Get
             ' Falls back to 32 when nothing is stored; YSStartup writes 32 here on every start.

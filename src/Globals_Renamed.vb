@@ -39,7 +39,7 @@ Module Globals_Renamed
     ''' <summary>
     ''' Used as the log section and the message-box title prefix throughout CDupElim.
     ''' </summary>
-    Public m_section As String
+    Public m_section As String = m_section_main
     Public Const m_demoLimit As Integer = 10
 
     'PUBLIC VARIABLES

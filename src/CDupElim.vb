@@ -20,14 +20,14 @@ Imports ElnetoShared.CYSUtil
     ''' <summary>
     ''' Drops the engine reference held since YSStartup.
     ''' </summary>
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
 
         m_engine = Nothing
 
     End Sub
 
     Protected Overrides Sub Finalize()
-        Class_Terminate_Renamed()
+        Class_Terminate()
         MyBase.Finalize()
     End Sub
     Private ReadOnly Property Key() As String Implements IModuleAPI.Key

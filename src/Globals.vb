@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Shared constants and state for the duplicate eliminator module.
 ''' </summary>
-Module Globals_Renamed
+Module Globals
 
     'PUBLIC CONSTANTS
     Public Const m_section_main As String = "DupElim"

@@ -120,31 +120,31 @@ Error_Handler:
 
         ' Progress marker, raised in steps of 2 before each statement, so the error box can report
         ' how far the method got.
-        Dim anInt As Integer = 2
+        Dim progress As Integer = 2
         Dim files As New CFileList
         Dim ctr As Integer
 
-        anInt = 4
+        progress = 4
         files.FileNameMask = "*.lic"
 
-        anInt = 6
+        progress = 6
         files.FolderName = My.Application.Info.DirectoryPath
 
-        anInt = 8
+        progress = 8
         ' Set before the loop so that no files, no recognised name or no matching key all give
         ' "False".
         YSSendMessage = "False"
 
-        anInt = 10
+        progress = 10
         WriteToLog("GetAddInFriendlyName", "Looking for " & My.Application.Info.DirectoryPath & "\*.lic")
 
-        anInt = 12
+        progress = 12
         WriteToLog("GetAddInFriendlyName", "Found " & CStr(files.FileCount) & " candidates")
 
-        anInt = 14
+        progress = 14
         For ctr = 1 To files.FileCount
 
-            anInt = 16
+            progress = 16
             WriteToLog("GetAddInFriendlyName", "Checking " & files.FileName(ctr))
 
             Dim id As Integer
@@ -218,7 +218,7 @@ Error_Handler:
         Exit Function
 
 Error_Handler:
-        YSUtil_MsgBox("Error occurred at line " & anInt & ".  Reason: " & Err.Description, , "DupElim.SendMessage")
+        YSUtil_MsgBox("Error occurred at line " & progress & ".  Reason: " & Err.Description, , "DupElim.SendMessage")
         YSUtil_MsgBox("Stack: " & System.Environment.StackTrace, , "DupElim.SendMessage")
 
     End Function

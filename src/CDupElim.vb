@@ -38,19 +38,19 @@ Imports ElnetoShared.CYSUtil
     End Property
     Private ReadOnly Property RegistryName() As String Implements IModuleAPI.RegistryName
         Get
-            Return "DupElim"
+            Return m_section_main
         End Get
     End Property
     Private ReadOnly Property FriendlyName() As String Implements IModuleAPI.FriendlyName
         Get
-            FriendlyName = "Eliminate Duplicates"
+            FriendlyName = m_friendlyName
         End Get
     End Property
     Private ReadOnly Property User() As String Implements IModuleAPI.User
         Get
             ' Read from the "DupElim" section with an empty default, so it is empty until
             ' something saves UserName.
-            Return GetSetting(YSUtil_GetAppTitle, "DupElim", "UserName", "")
+            Return GetSetting(YSUtil_GetAppTitle, m_section_main, "UserName", "")
         End Get
     End Property
     Private ReadOnly Property Version() As String Implements IModuleAPI.Version
@@ -70,7 +70,7 @@ Imports ElnetoShared.CYSUtil
         WriteToLog("DupElim.YSStartup", "Location: " & YSUtil_GetAppTitle())
 
         ' Overwrites any stored AddInId with the constant on every start.
-        SaveSetting(YSUtil_GetAppTitle, "DupElim", "AddInId", CStr(m_addInId))
+        SaveSetting(YSUtil_GetAppTitle, m_section_main, "AddInId", CStr(m_addInId))
 
         WriteToLog("DupElim.YSStartup", "Location (again): " & YSUtil_GetAppTitle())
 
@@ -310,13 +310,13 @@ Error_Handler:
 
         ' MaxDuplicates doubles as a first-run marker. Only this key is tested, so if it exists,
         ' other settings deleted later are not rewritten.
-        value = GetSetting(YSUtil_GetAppTitle(), "DupElim", "MaxDuplicates", -1)
+        value = GetSetting(YSUtil_GetAppTitle(), m_section_main, "MaxDuplicates", -1)
 
         If value = -1 Then
 
             ' The marker is written first, so the defaults below are written at most once while it
             ' exists.
-            SaveSetting(YSUtil_GetAppTitle(), "DupElim", "MaxDuplicates", 1000)
+            SaveSetting(YSUtil_GetAppTitle(), m_section_main, "MaxDuplicates", 1000)
 
             'Emails
             SaveSetting(YSUtil_GetAppTitle(), m_section_email, "FolderCount", 0)
